@@ -145,7 +145,7 @@ Partial Module Main
 
 			m_FaxPath = sys.ReadConfig("FAX_SERVER_MYF_FAXPATH", m_FaxPath)
 			' Valorizzazione Fasi Elaborazone FAX
-			m_FaxPath_Folder2Fax = If(sys.ReadConfig("FAX_SERVER_MYF_PATH_FOLDER2FAX", "folder2fax").StartsWith("\\"), sys.ReadConfig("FAX_SERVER_MYF_PATH_FOLDER2FAX", "folder2fax"), m_FaxPath)
+			m_FaxPath_Folder2Fax = If(sys.ReadConfig("FAX_SERVER_MYF_PATH_FOLDER2FAX", "folder2fax").StartsWith("\\"), sys.ReadConfig("FAX_SERVER_MYF_PATH_FOLDER2FAX", "folder2fax"), Path.Combine(m_FaxPath, sys.ReadConfig("FAX_SERVER_MYF_PATH_FOLDER2FAX", "folder2fax")))
 			' A value starting with "\\" is used as given; otherwise it goes under the base path,
 			' e.g. "\\srv\fax" and "fax2folder" give "\\srv\fax\fax2folder". Path.Combine also
 			' returns a rooted value such as "D:\x" unchanged.
@@ -661,10 +661,10 @@ Partial Module Main
 				'SubmittedTime     ( "Jan-01-2012 00:00:00" )
 				'SubmittedTime     ( "Gen-01-2012 00:00:00" )
 				Try
-					' "Gen-01-2012 10:30:00" is rebuilt as "2012/01/Gen" plus "10.30.00" and
+					' "Gen-01-2012 10:30:00" is rebuilt as "2012/01/Gen" plus "10:30:00" and
 					' parsed with it-IT. If parsing fails, DateTime stays MinValue.
 					Dim sDate As String = sFaxLog(colSendLog.SubmittedTime).Split(Space(1))(0).Split("-")(2) & "/" & sFaxLog(colSendLog.SubmittedTime).Split(Space(1))(0).Split("-")(1) & "/" & sFaxLog(colSendLog.SubmittedTime).Split(Space(1))(0).Split("-")(0)
-					Dim sTime As String = sFaxLog(colSendLog.SubmittedTime).Split(Space(1))(1).Replace(":", ".")
+					Dim sTime As String = sFaxLog(colSendLog.SubmittedTime).Split(Space(1))(1)
 					Dim myCulture As New System.Globalization.CultureInfo("it-IT", False)
 					UpdateFax.DateTime = DateTime.Parse(sDate & " " & sTime, myCulture)
 				Catch ex As Exception
@@ -818,7 +818,7 @@ Partial Module Main
 		Try
 			' Pages are rasterised at the given density, 300 by 300 when called from Send.
 			Dim settings = New ImageMagick.MagickReadSettings()
-			settings.Density = New ImageMagick.MagickGeometry(widthResolution, heightResolution)
+			settings.Density = New ImageMagick.Density(widthResolution, heightResolution)
 			' Settings the density to 300 dpi will create an image with a better quality
 
 			Using images = New ImageMagick.MagickImageCollection()
@@ -828,7 +828,7 @@ Partial Module Main
 				Using allTiffPages = New ImageMagick.MagickImageCollection()
 					For Each image In images
 						image.Format = ImageMagick.MagickFormat.Tiff
-						image.CompressionMethod = ImageMagick.CompressionMethod.Group4
+						image.Settings.Compression = ImageMagick.CompressionMethod.Group4
 
 						' Landscape pages are turned 90 degrees counter-clockwise, so every page
 						' is written in portrait.
@@ -838,7 +838,7 @@ Partial Module Main
 
 						' Group4 compression holds only black and white, so each page is made
 						' monochrome.
-						image.IsMonochrome = True
+						image.ColorType = ImageMagick.ColorType.Bilevel
 
 						allTiffPages.Add(image)
 					Next

@@ -212,7 +212,7 @@ namespace NorvoRa
 	[ComSourceInterfaces("NorvoRa.__xnErrors\0\0")]
 	[TypeLibType(TypeLibTypeFlags.FCanCreate)]
 	[ClassInterface(ClassInterfaceType.None)]
-	public class xnErrorsClass : _xnErrors, xnErrors, __xnErrors_Event
+	public partial class xnErrorsClass : _xnErrors, xnErrors, __xnErrors_Event
 	{
 		[DispId(1610809360)]
 		[MethodImpl(MethodImplOptions.InternalCall)]
