@@ -54,7 +54,7 @@ Public Class FaxServiceTests
 	End Function
 
 	Private Function Fax(ByVal sub1 As String, ByVal sub2 As String, Optional ByVal name As String = "") As String
-		Return Path.Combine(Path.Combine(faxPath, sub1), sub2, name)
+		Return Path.Combine(faxPath, sub1, sub2, name)
 	End Function
 
 	<Fact>
