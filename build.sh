@@ -9,8 +9,12 @@ if ! command -v mono >/dev/null || ! command -v gs >/dev/null || ! command -v xv
 	DEBIAN_FRONTEND=noninteractive apt-get install -y -q mono-complete ghostscript xvfb postgresql
 fi
 
-read -r pg_version pg_cluster _ < <(pg_lsclusters -h | head -n 1)
-pg_ctlcluster "$pg_version" "$pg_cluster" start 2>/dev/null || true
+read -r pg_version pg_cluster pg_port _ _ pg_data _ < <(pg_lsclusters -h | head -n 1)
+if ! pg_isready -q -p "$pg_port"; then
+	# Lock files left by a server that no longer runs keep a new one from starting.
+	rm -f "$pg_data/postmaster.pid" "/var/run/postgresql/.s.PGSQL.$pg_port.lock"
+	pg_ctlcluster "$pg_version" "$pg_cluster" start
+fi
 su postgres -c "psql -qtAc \"SELECT 1 FROM pg_roles WHERE rolname = 'lorvidor'\"" | grep -q 1 ||
 	su postgres -c "psql -qc \"CREATE ROLE lorvidor LOGIN PASSWORD 'lorvidor'\""
 su postgres -c "psql -qtAc \"SELECT 1 FROM pg_database WHERE datname = 'lorvidor'\"" | grep -q 1 ||
