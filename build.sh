@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Installs what is needed (Debian packages, NuGet packages), starts PostgreSQL with the fax
-# service's database, builds every part and runs all tests under Mono.
+# service's database, builds every part and runs all tests under Mono on Xvfb.
 set -euo pipefail
 cd "$(dirname "$0")"
 
@@ -23,7 +23,7 @@ PGPASSWORD=lorvidor psql -h 127.0.0.1 -U lorvidor -q -f 004_LorvidorNETServicesF
 
 dotnet build Lorvidor.slnx
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: *//')
-mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
+xvfb-run -a mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
 	tests/Interop.Tests/bin/Debug/net48/Interop.Tests.dll \
 	004_LorvidorNETServicesFaxApp/tests/bin/Debug/net48/LorvidorNETServicesFaxApp.Tests.dll \
 	-noshadow

@@ -5,14 +5,15 @@ Imports Lorvidor.NET.Services.Log
 Imports Xunit
 
 ''' <summary>
-''' Runs the service as its start does, on a fax server's folders made for each test under a new
-''' temporary folder, against the database that build.sh creates.
+''' Runs the service as its start does, with its log window, on a fax server's folders made for
+''' each test under a new temporary folder, against the database that build.sh creates.
 ''' </summary>
 Public Class FaxServiceTests
 	Implements IDisposable
 
 	Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "faxtest_" & Guid.NewGuid().ToString("N"))
 	Private ReadOnly faxPath As String = Path.Combine(folder, "fax")
+	Private ReadOnly form As New Debug.LogForm()
 
 	Public Sub New()
 		Directory.CreateDirectory(folder)
@@ -31,6 +32,7 @@ Public Class FaxServiceTests
 
 	Public Sub Dispose() Implements IDisposable.Dispose
 		If Main.ServiceLog IsNot Nothing Then Main.Stop()
+		form.Dispose()
 		Directory.Delete(folder, True)
 	End Sub
 
@@ -60,8 +62,9 @@ Public Class FaxServiceTests
 	<Fact>
 	Public Sub StartRunsTheTimerAndStopEndsIt()
 		Sql("UPDATE SYS_CFG SET CFVAL = @p0 WHERE CFKEY = @p1", "1", "FAX_SERVER_CHECK")
-		Main.Start(Nothing, folder)
+		Main.Start(form, folder)
 		Assert.Contains("Lorvidor.NET.Services.Fax STARTED; interval: 1", LogText())
+		Assert.Contains(DirectCast(form.Controls(0), ListBox).Items.Cast(Of String)(), Function(item) item.Contains("Lorvidor.NET.Services.Fax STARTED"))
 		Thread.Sleep(2500)
 		Assert.Contains("Lorvidor.NET.Services.Fax executed", LogText())
 
@@ -73,12 +76,12 @@ Public Class FaxServiceTests
 	Public Sub StartAbortsWithoutMyFaxOrAFolderAndStartsNoTimer()
 		Sql("UPDATE SYS_CFG SET CFVAL = @p0 WHERE CFKEY = @p1", "1", "FAX_SERVER_CHECK")
 		Sql("UPDATE SYS_CFG SET CFVAL = @p0 WHERE CFKEY = @p1", "OTHER", "FAX_SERVER")
-		Main.Start(Nothing, folder)
+		Main.Start(form, folder)
 		Assert.Contains("Lorvidor.NET.Services.Fax starting aborted; enabled: False", LogText())
 
 		Sql("UPDATE SYS_CFG SET CFVAL = @p0 WHERE CFKEY = @p1", "MYFAX", "FAX_SERVER")
 		Directory.Delete(Path.Combine(faxPath, "archive"))
-		Main.Start(Nothing, folder)
+		Main.Start(form, folder)
 		Assert.Contains("Can't find Archive path", LogText())
 
 		Thread.Sleep(1500)
@@ -142,7 +145,7 @@ Public Class FaxServiceTests
 		File.WriteAllBytes(Fax("fax2folder", "RCV1.tif"), {1, 2, 3, 4})
 		File.WriteAllBytes(Fax("fax2folder", "RCV2.tif"), {5, 6, 7, 8})
 		File.WriteAllLines(Fax("Recv_Log", "a_log.recv"), {header, line1, vbTab & " ", line2, missing})
-		Main.Start(Nothing, folder)
+		Main.Start(form, folder)
 
 		Main.Execute(Nothing)
 
@@ -161,6 +164,7 @@ Public Class FaxServiceTests
 
 	<Fact>
 	Public Sub SendHandsEachFaxToTheServerAsTifAndContact()
+		Main.Start(form, folder)
 		Dim pdf As String = Path.Combine(folder, "two.pdf")
 		Using pages As New MagickImageCollection()
 			pages.Add(New MagickImage(MagickColors.White, 300, 200))
@@ -170,7 +174,6 @@ Public Class FaxServiceTests
 		Dim id As Integer = CInt(Sql("INSERT INTO SYS_FAX (CDAZI, FXTYP, FXNUM, FXRAS) VALUES ('01', 3, '+39 (02) 1234.567', 'Beta, Srl') RETURNING RECORD_ID"))
 		Dim attachment As Integer = CInt(Sql("INSERT INTO SYS_ATT (ATTBL, ATKEY, ATNAM, ATDOC) VALUES ('SYS_FAX', @p0, 'two.PDF', @p1) RETURNING RECORD_ID", id, File.ReadAllBytes(pdf)))
 		Dim wrong As Integer = CInt(Sql("INSERT INTO SYS_FAX (FXTYP, FXNUM) VALUES (3, '( )') RETURNING RECORD_ID"))
-		Main.Start(Nothing, folder)
 
 		Main.Execute(Nothing)
 
@@ -204,7 +207,7 @@ Public Class FaxServiceTests
 			lines.Add(String.Join(vbTab, columns))
 		Next
 		File.WriteAllLines(Fax("Send_Log", "a_log.send"), lines)
-		Main.Start(Nothing, folder)
+		Main.Start(form, folder)
 
 		Main.Execute(Nothing)
 
