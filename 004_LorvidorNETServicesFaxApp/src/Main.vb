@@ -321,6 +321,7 @@ Partial Module Main
 		Dim iNewFax As Integer = Check()
 		Dim iSentFax As Integer = Send()
 		Dim iClosedFax As Integer = Close()
+		success = True
 		If iNewFax + iSentFax + iClosedFax > 0 Then
 			Dim msg As New Log.Message(Log.MessageTypes.Informative)
 			msg.Append("Lorvidor.NET.Services.Fax executed")
@@ -393,7 +394,7 @@ Partial Module Main
 	''' e.g. "12_34.tif" gives "12_34".
 	''' </summary>
 	Private Function ExtractFXREF(ByVal sDocqFile As String) As String
-		Return sDocqFile.Replace(".PDF", "").Replace(".pdf", "").Replace(".TIF", "").Replace(".tif", "").Replace(".TIFF", "").Replace(".tiff", "").Trim()
+		Return sDocqFile.Replace(".PDF", "").Replace(".pdf", "").Replace(".TIFF", "").Replace(".tiff", "").Replace(".TIF", "").Replace(".tif", "").Trim()
 	End Function
 	''' <summary>
 	''' The prefix is turned into "00" and punctuation is removed, then the own country code is
@@ -518,9 +519,11 @@ Partial Module Main
 								Dim FaxValues As New Values()
 								Dim fxref As String = Provider.CNull(row("FXREF"))
 								' The fax name is appended to any existing FXREF with "|", and
-								' FXTYP 4 marks the row as handed to the fax server.
+								' FXTYP 4 marks the row as handed to the fax server. The row keeps
+								' the names, so the next attachment's name is appended to them.
 								If fxref.Length > 0 Then fxref &= "|"
 								fxref &= faxName
+								row("FXREF") = fxref
 								FaxValues.Add("FXREF", fxref, SqlDataTypes.Text)
 								FaxValues.Add("FXTYP", 4, SqlDataTypes.Integer)
 								sysFax = New Database.Query(ServiceData, ServiceLog)
@@ -541,6 +544,9 @@ Partial Module Main
 							msgErr.Append("fax", Provider.CNull(row("FXNUM")))
 							m_ServiceLog.Add(msgErr)
 						End If
+						' The temporary copy, and the tif where it was not handed on, are deleted.
+						File.Delete(faxFileTemp)
+						File.Delete(faxFileTemp + ".tif")
 					Next
 				Else
 					Dim msgErr As New Log.Message(Log.MessageTypes.Err)
@@ -662,12 +668,18 @@ Partial Module Main
 				'SubmittedTime     ( "Gen-01-2012 00:00:00" )
 				Try
 					' "Gen-01-2012 10:30:00" is rebuilt as "2012/01/Gen" plus "10:30:00" and
-					' parsed with it-IT. If parsing fails, DateTime stays MinValue.
+					' parsed with it-IT. If parsing fails, the error is logged, DateTime stays
+					' MinValue and FXDAT is left as it was.
 					Dim sDate As String = sFaxLog(colSendLog.SubmittedTime).Split(Space(1))(0).Split("-")(2) & "/" & sFaxLog(colSendLog.SubmittedTime).Split(Space(1))(0).Split("-")(1) & "/" & sFaxLog(colSendLog.SubmittedTime).Split(Space(1))(0).Split("-")(0)
 					Dim sTime As String = sFaxLog(colSendLog.SubmittedTime).Split(Space(1))(1)
 					Dim myCulture As New System.Globalization.CultureInfo("it-IT", False)
 					UpdateFax.DateTime = DateTime.Parse(sDate & " " & sTime, myCulture)
 				Catch ex As Exception
+					Dim msgDate As New Log.Message(Log.MessageTypes.Warning)
+					msgDate.Append("Error reading submitted time")
+					msgDate.Append("fxref", sFXREF)
+					msgDate.Append("err", ex.Message)
+					m_ServiceLog.Add(msgDate)
 				End Try
 
 				UpdateFax.Log = ""
@@ -768,10 +780,10 @@ Partial Module Main
 
 				'file fax originale
 				table = New Table("SYS_FAX")
-				table.Fields.AddList("RECORD_ID")
-				' The match is on the whole FXREF together with FXTYP 4. Only the first matching
-				' row is updated.
-				table.Where.And("FXREF", SqlOperators.Equal, sFXREF, SqlDataTypes.Text)
+				table.Fields.AddList("RECORD_ID, FXREF")
+				' The match is on one of the "|"-separated names in FXREF together with FXTYP 4.
+				' Only the first matching row is updated.
+				table.Where.And("'|' || FXREF || '|'", SqlOperators.Like, "%|" & sFXREF & "|%", SqlDataTypes.Text)
 				table.Where.And("FXTYP", SqlOperators.Equal, 4, SqlDataTypes.Integer)
 				sysFax = New Database.Query(ServiceData, ServiceLog)
 				tableResult = sysFax.Select(table)
@@ -781,13 +793,16 @@ Partial Module Main
 					'aggiornamento fax
 					table = New Table("SYS_FAX")
 					Dim FaxValues As New Values()
-					FaxValues.Add("FXDAT", UpdateFax.DateTime, SqlDataTypes.DateTime)
+					If UpdateFax.DateTime <> DateTime.MinValue Then FaxValues.Add("FXDAT", UpdateFax.DateTime, SqlDataTypes.DateTime)
 					FaxValues.Add("FXOBJ", "Fax inviato a " & UpdateFax.CSID, SqlDataTypes.Text)
 					FaxValues.Add("FXTXT", UpdateFax.Log, SqlDataTypes.Text)
-					' FXTYP becomes 1 on success and 6 on failure. Either way the row leaves state
-					' 4 and is not matched again.
-					FaxValues.Add("FXTYP", IIf(Not UpdateFax.Failure, 1, 6), SqlDataTypes.Integer)
-					FaxValues.Add("FXREF", UpdateFax.Ref, SqlDataTypes.Text)
+					' After a sent fax, the names of the row's other faxes stay in FXREF and the row
+					' stays at FXTYP 4 until the last of them. Then, or at the first failure, FXTYP
+					' becomes 1 on success and 6 on failure; the row leaves state 4 and is not
+					' matched again.
+					Dim pending As String = If(UpdateFax.Failure, "", String.Join("|", Provider.CNull(tableResult.Rows(0)("FXREF")).Split("|"c).Where(Function(name) name <> sFXREF).ToArray()))
+					FaxValues.Add("FXTYP", IIf(pending.Length > 0, 4, IIf(Not UpdateFax.Failure, 1, 6)), SqlDataTypes.Integer)
+					FaxValues.Add("FXREF", If(pending.Length > 0, pending, UpdateFax.Ref), SqlDataTypes.Text)
 					FaxValues.Add("FXRE2", sArchive(0), SqlDataTypes.Text)
 					FaxValues.Add("FXSTA", 1, SqlDataTypes.Integer)
 					table.Where = New Expression("RECORD_ID", SqlOperators.Equal, UpdateFax.RecordId, SqlDataTypes.Integer)

@@ -173,7 +173,9 @@ Public Class FaxServiceTests
 		End Using
 		Dim id As Integer = CInt(Sql("INSERT INTO SYS_FAX (CDAZI, FXTYP, FXNUM, FXRAS) VALUES ('01', 3, '+39 (02) 1234.567', 'Beta, Srl') RETURNING RECORD_ID"))
 		Dim attachment As Integer = CInt(Sql("INSERT INTO SYS_ATT (ATTBL, ATKEY, ATNAM, ATDOC) VALUES ('SYS_FAX', @p0, 'two.PDF', @p1) RETURNING RECORD_ID", id, File.ReadAllBytes(pdf)))
+		Dim second As Integer = CInt(Sql("INSERT INTO SYS_ATT (ATTBL, ATKEY, ATNAM, ATDOC) VALUES ('SYS_FAX', @p0, 'again.pdf', @p1) RETURNING RECORD_ID", id, File.ReadAllBytes(pdf)))
 		Dim wrong As Integer = CInt(Sql("INSERT INTO SYS_FAX (FXTYP, FXNUM) VALUES (3, '( )') RETURNING RECORD_ID"))
+		Dim temporary() As String = Directory.GetFiles(Path.GetTempPath(), "tmp*")
 
 		Main.Execute(Nothing)
 
@@ -186,7 +188,8 @@ Public Class FaxServiceTests
 							End Sub)
 		End Using
 		Assert.Equal("ACME,Beta  Srl,021234567", File.ReadAllText(Fax("folder2fax", name & "_contact.csv")))
-		Assert.Equal(name, Sql("SELECT FXREF FROM SYS_FAX WHERE RECORD_ID = @p0 AND FXTYP = 4", id))
+		Assert.Equal(name & "|" & id & "_" & second, Sql("SELECT FXREF FROM SYS_FAX WHERE RECORD_ID = @p0 AND FXTYP = 4", id))
+		Assert.Equal(temporary, Directory.GetFiles(Path.GetTempPath(), "tmp*"))
 		Assert.Equal(3, CInt(Sql("SELECT FXTYP FROM SYS_FAX WHERE RECORD_ID = @p0", wrong)))
 		Assert.Contains("Error sending new fax. Wrong fax number; id: " & wrong, LogText())
 	End Sub
@@ -196,12 +199,15 @@ Public Class FaxServiceTests
 		Dim sent As Integer = CInt(Sql("INSERT INTO SYS_FAX (FXTYP, FXREF) VALUES (4, '7_8') RETURNING RECORD_ID"))
 		Dim failed As Integer = CInt(Sql("INSERT INTO SYS_FAX (FXTYP, FXREF) VALUES (4, '9_10') RETURNING RECORD_ID"))
 		Dim lost As Integer = CInt(Sql("INSERT INTO SYS_FAX (FXTYP, FXREF) VALUES (4, '11_12') RETURNING RECORD_ID"))
-		File.WriteAllBytes(Fax("archive", "7_8_001_submit.tif"), {1})
-		File.WriteAllBytes(Fax("archive", "9_10_001_submit.tif"), {1})
+		Dim two As Integer = CInt(Sql("INSERT INTO SYS_FAX (FXTYP, FXREF) VALUES (4, '13_14|13_15') RETURNING RECORD_ID"))
+		For Each name As String In {"7_8", "9_10", "13_14", "13_15"}
+			File.WriteAllBytes(Fax("archive", name & "_001_submit.tif"), {1})
+		Next
 		Dim columns() As String = Enumerable.Repeat("x", 21).ToArray()
 		Dim lines As New List(Of String) From {"header"}
-		columns(6) = "Dic-15-2026 10:30:00"
-		For Each fax As String In {"7_8.tif S", "9_10.tif F", "11_12.tif S"}
+		' The last line has no submitted time.
+		For Each fax As String In {"7_8.tif S", "9_10.tif F", "11_12.tif S", "13_14.tif S", "13_15.tif S "}
+			columns(6) = If(fax.EndsWith(" "), "", "Dic-15-2026 10:30:00")
 			columns(7) = fax.Split(" "c)(0)
 			columns(9) = fax.Split(" "c)(1)
 			lines.Add(String.Join(vbTab, columns))
@@ -214,6 +220,8 @@ Public Class FaxServiceTests
 		Assert.Equal(1, CInt(Sql("SELECT FXTYP FROM SYS_FAX WHERE RECORD_ID = @p0 AND FXDAT = '2026-12-15 10:30:00' AND FXRE2 = @p1 AND FXTXT LIKE 'Job: x%'", sent, Fax("archive", "7_8_001_submit.tif"))))
 		Assert.Equal(6, CInt(Sql("SELECT FXTYP FROM SYS_FAX WHERE RECORD_ID = @p0", failed)))
 		Assert.Equal(4, CInt(Sql("SELECT FXTYP FROM SYS_FAX WHERE RECORD_ID = @p0", lost)))
+		Assert.Equal(1, CInt(Sql("SELECT FXTYP FROM SYS_FAX WHERE RECORD_ID = @p0 AND FXDAT = '2026-12-15 10:30:00' AND FXREF = '13_15'", two)))
+		Assert.Contains("Error reading submitted time; fxref: 13_15", LogText())
 		Assert.Contains("File not found on Archive Path; fxref: 11_12", LogText())
 		Assert.True(File.Exists(Fax("Send_Log", "CPT_Processed", "a_log.send")))
 

@@ -5,6 +5,7 @@ Namespace Global.Lorvidor.NET.Services.Database
 
 	Public Enum SqlOperators
 		Equal
+		[Like]
 	End Enum
 
 	Public Enum SqlDataTypes
@@ -46,13 +47,14 @@ Namespace Global.Lorvidor.NET.Services.Database
 	''' with Integer goes in as 3.
 	''' </summary>
 	Friend Class Term
-		Private ReadOnly m_Value As Object, m_DataType As SqlDataTypes
+		Private ReadOnly m_Value As Object, m_DataType As SqlDataTypes, m_Operator As SqlOperators
 		Public ReadOnly Field As String
 
-		Public Sub New(ByVal field As String, ByVal value As Object, ByVal dataType As SqlDataTypes)
+		Public Sub New(ByVal field As String, ByVal value As Object, ByVal dataType As SqlDataTypes, Optional ByVal [operator] As SqlOperators = SqlOperators.Equal)
 			Me.Field = field
 			m_Value = value
 			m_DataType = dataType
+			m_Operator = [operator]
 		End Sub
 
 		''' <summary>
@@ -82,7 +84,7 @@ Namespace Global.Lorvidor.NET.Services.Database
 		End Function
 
 		Public Function Equality(ByVal command As NpgsqlCommand) As String
-			Return Field & " = " & Parameter(command)
+			Return Field & If(m_Operator = SqlOperators.Like, " LIKE ", " = ") & Parameter(command)
 		End Function
 	End Class
 
@@ -100,7 +102,7 @@ Namespace Global.Lorvidor.NET.Services.Database
 		End Sub
 
 		Public Sub [And](ByVal field As String, ByVal [operator] As SqlOperators, ByVal value As Object, ByVal dataType As SqlDataTypes)
-			m_Terms.Add(New Term(field, value, dataType))
+			m_Terms.Add(New Term(field, value, dataType, [operator]))
 		End Sub
 
 		Friend Function Sql(ByVal command As NpgsqlCommand) As String
