@@ -8,7 +8,7 @@ namespace ConceptComTimeSurvey
     /// This is the event interface of cptTimeSurveyQty. The runtime finds the provider through the
     /// ComEventInterface attribute; the provider's add_ and remove_ methods implement it.
     /// </summary>
-    [ComEventInterface(typeof(__cptTimeSurveyQty), typeof(__cptTimeSurveyQty_EventProvider)), ComVisible(false), TypeLibType((short) 0x10)]
+    [ComEventInterface(typeof(__cptTimeSurveyQty), typeof(__cptTimeSurveyQty_EventProvider)), ComVisible(false), TypeLibType(TypeLibTypeFlags.FHidden)]
     public interface __cptTimeSurveyQty_Event
     {
         void add_ChangeRilRight(__cptTimeSurveyQty_ChangeRilRightEventHandler handler);

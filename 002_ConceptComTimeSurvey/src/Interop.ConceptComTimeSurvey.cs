@@ -40,18 +40,13 @@ namespace ConceptComTimeSurvey
             {
                 this.m_ChangeRilRightDelegate();
             }
-            else
-            {
-                return;
-            }
-
         }
     }
 
     /// <summary>
     /// This is a dispatch-only event interface. DispId 1 is the only event member.
     /// </summary>
-    [ComImport, TypeLibType((short) 0x1090), Guid("4346E4A0-4FCB-4D15-8CE0-378F533EE7FF"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable), Guid("4346E4A0-4FCB-4D15-8CE0-378F533EE7FF"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface __cptTimeSurveyQty
     {
         [MethodImpl(MethodImplOptions.InternalCall), DispId(1), PreserveSig]
@@ -78,14 +73,14 @@ namespace ConceptComTimeSurvey
                     this.Init();
                 }
                 __cptTimeSurveyQty_SinkHelper helper = new __cptTimeSurveyQty_SinkHelper();
-                int num = 0;
+                int cookie = 0;
                 // Each handler gets its own sink helper and its own Advise cookie, so one
                 // subscription never shares a connection with another.
-                this.m_ConnectionPoint.Advise(helper, out num);
-                helper.m_dwCookie = num;
+                this.m_ConnectionPoint.Advise(helper, out cookie);
+                helper.m_dwCookie = cookie;
                 // The delegate is set only after Advise succeeds. If Advise throws, the helper is
                 // never added to the list and no handler is attached.
-                helper.m_ChangeRilRightDelegate = (__cptTimeSurveyQty_ChangeRilRightEventHandler) Delegate.Combine(helper.m_ChangeRilRightDelegate, handler);
+                helper.m_ChangeRilRightDelegate = handler;
                 this.m_aEventSinkHelpers.Add(helper);
             }
             finally
@@ -111,13 +106,11 @@ namespace ConceptComTimeSurvey
 
         private void Init()
         {
-            IConnectionPoint ppCP = null;
-            // These bytes are the source interface GUID in its in-memory layout. The first three
-            // fields are little-endian, so the GUID reads as 4346E4A0-4FCB-4D15-8CE0-378F533EE7FF,
-            // which matches the __cptTimeSurveyQty event interface.
-            Guid rclsid = new Guid(new byte[] { 160, 0xe4, 70, 0x43, 0xcb, 0x4f, 0x15, 0x4d, 140, 0xe0, 0x37, 0x8f, 0x53, 0x3e, 0xe7, 0xff });
-            this.m_ConnectionPointContainer.FindConnectionPoint(ref rclsid, out ppCP);
-            this.m_ConnectionPoint = (IConnectionPoint) ppCP;
+            IConnectionPoint connectionPoint = null;
+            // This must match the Guid on the __cptTimeSurveyQty event interface.
+            Guid eventsId = new Guid("4346E4A0-4FCB-4D15-8CE0-378F533EE7FF");
+            this.m_ConnectionPointContainer.FindConnectionPoint(ref eventsId, out connectionPoint);
+            this.m_ConnectionPoint = connectionPoint;
             this.m_aEventSinkHelpers = new ArrayList();
         }
 
@@ -173,7 +166,7 @@ namespace ConceptComTimeSurvey
         }
     }
 
-    [ComImport, Guid("71169D2A-902D-4C30-8996-26639315A508"), TypeLibType((short) 0x10d0)]
+    [ComImport, Guid("71169D2A-902D-4C30-8996-26639315A508"), TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     public interface _cptTimeSurveyQty
     {
         /// <summary>
@@ -184,7 +177,7 @@ namespace ConceptComTimeSurvey
         void RestoreOriginal();
     }
 
-    [ComImport, ComConversionLoss, TypeLibType((short) 0x10d0), Guid("DE241D45-4658-437F-989C-198F8A2B32C7")]
+    [ComImport, ComConversionLoss, TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable), Guid("DE241D45-4658-437F-989C-198F8A2B32C7")]
     public interface _cptTimeSurvey
     {
         [DispId(0x68020000), MethodImpl(MethodImplOptions.InternalCall), SpecialName][return: MarshalAs(UnmanagedType.BStr)]
@@ -246,7 +239,7 @@ namespace ConceptComTimeSurvey
         string GetTable([In, MarshalAs(UnmanagedType.BStr)] string sTable, [In, MarshalAs(UnmanagedType.BStr)] string sFirm, [In, Out, Optional, DefaultParameterValue(true)] ref bool bAddSpaces);
     }
 
-    [ComImport, Guid("8B952AFD-E5FF-4958-8D8D-F9B68B7947D1"), TypeLibType((short) 0x10d0)]
+    [ComImport, Guid("8B952AFD-E5FF-4958-8D8D-F9B68B7947D1"), TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     public interface _cptTimeSurveyDets
     {
         [DispId(0x60020005), MethodImpl(MethodImplOptions.InternalCall)]
@@ -255,25 +248,25 @@ namespace ConceptComTimeSurvey
         void RestoreOriginalQuantities([In, Optional, DefaultParameterValue(true)] bool bRestoreChildren);
     }
 
-    [ComImport, TypeLibType((short) 0x10d0), Guid("CBEBCBFA-1C91-4058-A104-761E4137C7BC")]
+    [ComImport, TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable), Guid("CBEBCBFA-1C91-4058-A104-761E4137C7BC")]
     public interface _cptTimeSurveyErrs : IEnumerable
     {
         /// <summary>
         /// DispId -4 is the standard DISPID_NEWENUM. The custom marshaler maps the returned
         /// IEnumVARIANT to IEnumerator, which makes foreach work over the errors.
         /// </summary>
-        [DispId(-4), MethodImpl(MethodImplOptions.InternalCall), TypeLibFunc((short) 0x40)][return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType="System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
+        [DispId(-4), MethodImpl(MethodImplOptions.InternalCall), TypeLibFunc(TypeLibFuncFlags.FHidden)][return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType="System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
         new IEnumerator GetEnumerator();
     }
 
-    [TypeLibType((short) 0x10d0), Guid("D754FD19-79BF-4D06-9E01-703971D7686B"), ComImport]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable), Guid("D754FD19-79BF-4D06-9E01-703971D7686B"), ComImport]
     public interface _cptTimeSurveyDet
     {
         [DispId(0x6002000b), MethodImpl(MethodImplOptions.InternalCall)]
         void ResetSurveyID();
     }
 
-    [ComImport, Guid("414F1BF9-25D2-4E0E-96EF-2B70B774F828"), TypeLibType((short) 0x10d0)]
+    [ComImport, Guid("414F1BF9-25D2-4E0E-96EF-2B70B774F828"), TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     public interface _cptTimeSurveyObj
     {
         [DispId(0x68020002), SpecialName, MethodImpl(MethodImplOptions.InternalCall)][return: MarshalAs(UnmanagedType.BStr)]
