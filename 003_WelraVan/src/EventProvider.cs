@@ -5,7 +5,7 @@ using System.Runtime.InteropServices.ComTypes;
 
 using System.Collections;
 
-// Helper class containing Scurce Event Sink  
+// Helper class containing Source Event Sink  
 namespace WelraVan
 {
 	//----------------------------------------

@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 using System.Runtime.InteropServices.ComTypes;
 
 
-// Helper class containing Scurce Event Sink  
+// Helper class containing Source Event Sink  
 namespace WelraVan
 {
 	/// <summary>
@@ -32,38 +32,38 @@ namespace WelraVan
 		/// Every callback does nothing when its delegate is null, because each sink sets just one
 		/// of the seven delegates.
 		/// </summary>
-		public void WMCommand(System.Int32 a, ref System.Int32 b, ref System.Int32 c) 
+		public void WMCommand(System.Int32 hDlg, ref System.Int32 wParam, ref System.Int32 lParam) 
 		{ 
-			if (null != m_WMCommandDelegate) m_WMCommandDelegate(a, ref b, ref c);
+			if (null != m_WMCommandDelegate) m_WMCommandDelegate(hDlg, ref wParam, ref lParam);
 			return;
 		}
-		public void InitDialog(System.Int32 a) 
+		public void InitDialog(System.Int32 hDlg) 
 		{ 
-			if (null != m_InitDialogDelegate) m_InitDialogDelegate(a);
+			if (null != m_InitDialogDelegate) m_InitDialogDelegate(hDlg);
 			return;
 		}
-		public void FileChange(System.Int32 a) 
+		public void FileChange(System.Int32 hDlg) 
 		{ 
-			if (null != m_FileChangeDelegate) m_FileChangeDelegate(a);
+			if (null != m_FileChangeDelegate) m_FileChangeDelegate(hDlg);
 			return;
 		}
-		public void FolderChange(System.Int32 a) 
+		public void FolderChange(System.Int32 hDlg) 
 		{ 
-			if (null != m_FolderChangeDelegate) m_FolderChangeDelegate(a);
+			if (null != m_FolderChangeDelegate) m_FolderChangeDelegate(hDlg);
 			return;
 		}
 		/// <summary>
 		/// The ref flag goes back to the component, so a handler that changes it alters what the
 		/// component sees after OK.
 		/// </summary>
-		public void DialogOK(ref System.Boolean a) 
+		public void DialogOK(ref System.Boolean bCancel) 
 		{ 
-			if (null != m_DialogOKDelegate) m_DialogOKDelegate(ref a);
+			if (null != m_DialogOKDelegate) m_DialogOKDelegate(ref bCancel);
 			return;
 		}
-		public void TypeChange(System.Int32 a) 
+		public void TypeChange(System.Int32 hDlg) 
 		{ 
-			if (null != m_TypeChangeDelegate) m_TypeChangeDelegate(a);
+			if (null != m_TypeChangeDelegate) m_TypeChangeDelegate(hDlg);
 			return;
 		}
 		public void DialogClose()
