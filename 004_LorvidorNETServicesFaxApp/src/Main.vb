@@ -297,7 +297,7 @@ Partial Module Main
 			m_ServiceLog.Add(msg)
 		End Try
 	End Sub
-	Private Sub m_Log_MessageAdded(ByVal msg As Log.Message) Handles m_ServiceLog.MessageAdded
+	Private Sub m_ServiceLog_MessageAdded(ByVal msg As Log.Message) Handles m_ServiceLog.MessageAdded
 		' *************************************************************************************************
 		' Messages to Log Form
 		' *************************************************************************************************
@@ -316,12 +316,9 @@ Partial Module Main
 	''' summary is logged only when at least one count is above zero.
 	''' </summary>
 	Private Function ExecuteFaxServer() As Boolean
-		Dim success As Boolean
-
 		Dim iNewFax As Integer = Check()
 		Dim iSentFax As Integer = Send()
 		Dim iClosedFax As Integer = Close()
-		success = True
 		If iNewFax + iSentFax + iClosedFax > 0 Then
 			Dim msg As New Log.Message(Log.MessageTypes.Informative)
 			msg.Append("Lorvidor.NET.Services.Fax executed")
@@ -330,7 +327,7 @@ Partial Module Main
 			msg.Append("closedfax", iClosedFax.ToString())
 			m_ServiceLog.Add(msg)
 		End If
-		Return success
+		Return True
 	End Function
 
 	'*************************************************************
@@ -339,13 +336,12 @@ Partial Module Main
 	'*************************************************************
 	'*************************************************************
 	Private Function Check() As Integer
-		Dim newLastDate As DateTime, lastDate As DateTime
+		Dim lastDate As DateTime
 		Dim firstLine As Boolean
 		Dim logFile As String, line As String
 
 		Try
-			newLastDate = sys.ReadConfig("FAX_SERVER_MYF_DATE_RECEIVED", DateTime.MinValue)
-			lastDate = newLastDate
+			lastDate = sys.ReadConfig("FAX_SERVER_MYF_DATE_RECEIVED", DateTime.MinValue)
 
 			' Only top-level *_log.recv files are read. The first line of each is a header, and
 			' lines holding only tabs or blanks are skipped.
@@ -462,7 +458,7 @@ Partial Module Main
 	''' </summary>
 	Private Function Send() As Integer
 		Dim recordId As String = ""
-		Dim faxNumber As String = "", faxFiles As String = ""
+		Dim faxNumber As String = "", attachmentId As String = ""
 		Dim firmName As String, firmAlias As String
 
 		Try
@@ -472,7 +468,7 @@ Partial Module Main
 			Dim sysFax As Database.Query = New Database.Query(ServiceData, ServiceLog)
 			For Each row As DataRow In sysFax.Select(table).Rows
 				recordId = Provider.CZero(row("RECORD_ID")).ToString()
-				faxFiles = ""
+				attachmentId = ""
 				faxNumber = FilterFaxNumber(Provider.CNull(row("FXNUM")), m_InternationalCodePrefix, m_InternationalCode)
 				' Commas are replaced by spaces because the contact file is a single
 				' comma-separated line.
@@ -495,15 +491,15 @@ Partial Module Main
 					' Attachments are picked by the last three letters of the name, in any case,
 					' so only PDF files are sent.
 					table.Where.And("LOWER(RIGHT(ATNAM, 3))", SqlOperators.Equal, "pdf", SqlDataTypes.Text)
-					For Each row2 As DataRow In sysFax.Select(table).Rows
-						faxFiles = Provider.CZero(row2("RECORD_ID").ToString()).ToString()
+					For Each attachmentRow As DataRow In sysFax.Select(table).Rows
+						attachmentId = Provider.CZero(attachmentRow("RECORD_ID")).ToString()
 
 						Dim faxFileTemp As String = IO.Path.GetTempFileName()
-						Dim faxName As String = recordId & "_" & faxFiles
+						Dim faxName As String = recordId & "_" & attachmentId
 
 						' A read or conversion failure leaves the row at FXTYP 3, so it is tried
 						' again on the next pass.
-						If sys.ReadAttachment(faxFiles, faxFileTemp) Then
+						If sys.ReadAttachment(attachmentId, faxFileTemp) Then
 							If ConvertPDF2TIF(faxFileTemp, faxFileTemp + ".tif", 300, 300) Then
 								File.Move(faxFileTemp + ".tif", Path.Combine(m_FaxPath_Folder2Fax, faxName & ".tif"))
 
@@ -573,13 +569,12 @@ Partial Module Main
 	'*************************************************************
 	'*************************************************************
 	Private Function Close() As Integer
-		Dim newLastDate As DateTime, lastDate As DateTime
+		Dim lastDate As DateTime
 		Dim firstLine As Boolean
 		Dim logFile As String, line As String
 
 		Try
-			newLastDate = sys.ReadConfig("FAX_SERVER_MYF_DATE_CLOSED", DateTime.MinValue)
-			lastDate = newLastDate
+			lastDate = sys.ReadConfig("FAX_SERVER_MYF_DATE_CLOSED", DateTime.MinValue)
 
 			' This is the same pass as Check, over *_log.send files: the header line is skipped,
 			' blank lines are ignored, and the log is archived after reading.
@@ -686,7 +681,7 @@ Partial Module Main
 				' Each detail has its own Try, so a missing column drops only that line of the
 				' text.
 				Try
-					UpdateFax.Log &= "Job: " & UpdateFax.JobId.ToString & vbCrLf
+					UpdateFax.Log &= "Job: " & UpdateFax.JobId & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
@@ -702,7 +697,7 @@ Partial Module Main
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Utente: " & UpdateFax.User.ToString & vbCrLf
+					UpdateFax.Log &= "Utente: " & UpdateFax.User & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
@@ -710,71 +705,71 @@ Partial Module Main
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Sender: " & sFaxLog(colSendLog.Sender).ToString & vbCrLf
+					UpdateFax.Log &= "Sender: " & sFaxLog(colSendLog.Sender) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Server IP: " & sFaxLog(colSendLog.ServerIp).ToString & vbCrLf
+					UpdateFax.Log &= "Server IP: " & sFaxLog(colSendLog.ServerIp) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Company: " & sFaxLog(colSendLog.Company).ToString & vbCrLf
+					UpdateFax.Log &= "Company: " & sFaxLog(colSendLog.Company) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Recipient: " & sFaxLog(colSendLog.Recipient).ToString & vbCrLf
+					UpdateFax.Log &= "Recipient: " & sFaxLog(colSendLog.Recipient) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Number: " & sFaxLog(colSendLog.Number).ToString & vbCrLf
+					UpdateFax.Log &= "Number: " & sFaxLog(colSendLog.Number) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Submitted Time: " & sFaxLog(colSendLog.SubmittedTime).ToString & vbCrLf
+					UpdateFax.Log &= "Submitted Time: " & sFaxLog(colSendLog.SubmittedTime) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Sent Time: " & sFaxLog(colSendLog.SentTime).ToString & vbCrLf
+					UpdateFax.Log &= "Sent Time: " & sFaxLog(colSendLog.SentTime) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Docq File: " & sFaxLog(colSendLog.DocqFile).ToString & vbCrLf
+					UpdateFax.Log &= "Docq File: " & sFaxLog(colSendLog.DocqFile) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Pagine: " & sFaxLog(colSendLog.Pages).ToString & vbCrLf
+					UpdateFax.Log &= "Pagine: " & sFaxLog(colSendLog.Pages) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Velocità: " & sFaxLog(colSendLog.Speed).ToString & vbCrLf
+					UpdateFax.Log &= "Velocità: " & sFaxLog(colSendLog.Speed) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Qualità: " & sFaxLog(colSendLog.Quality).ToString & vbCrLf
+					UpdateFax.Log &= "Qualità: " & sFaxLog(colSendLog.Quality) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Dimensioni: " & sFaxLog(colSendLog.Size).ToString & vbCrLf
+					UpdateFax.Log &= "Dimensioni: " & sFaxLog(colSendLog.Size) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Tempo Invio: " & sFaxLog(colSendLog.TTS).ToString & vbCrLf
+					UpdateFax.Log &= "Tempo Invio: " & sFaxLog(colSendLog.TTS) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Linea: " & sFaxLog(colSendLog.Line).ToString & vbCrLf
+					UpdateFax.Log &= "Linea: " & sFaxLog(colSendLog.Line) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "CSID: " & sFaxLog(colSendLog.CSID).ToString & vbCrLf
+					UpdateFax.Log &= "CSID: " & sFaxLog(colSendLog.CSID) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "CommonID: " & sFaxLog(colSendLog.COMMONID).ToString & vbCrLf
+					UpdateFax.Log &= "CommonID: " & sFaxLog(colSendLog.COMMONID) & vbCrLf
 				Catch ex As Exception
 				End Try
 				Try
-					UpdateFax.Log &= "Notify: " & sFaxLog(colSendLog.Notify).ToString & vbCrLf
+					UpdateFax.Log &= "Notify: " & sFaxLog(colSendLog.Notify) & vbCrLf
 				Catch ex As Exception
 				End Try
 
